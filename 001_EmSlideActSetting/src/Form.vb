@@ -242,7 +242,7 @@ Public Class Form
             System.Reflection.Assembly.GetExecutingAssembly
         '実行中のアセンブリの場所を取得する
         Dim executingPath As String = _
-            System.IO.Path.GetDirectoryName(executingAssembly.GetName().CodeBase)
+            System.IO.Path.GetDirectoryName(executingAssembly.Location)
         Return executingPath
     End Function
 End Class

@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using MicrosoftWindowsCEForms = Microsoft.WindowsCE.Forms;
 using System.Drawing;
 using SybeVo.WMDevice.Subset;
 
@@ -14,6 +13,16 @@ namespace SybeVo.Windows.Forms
 		protected int DisplayExpand;
 
 		protected int ToolBarHeight;
+
+		/// <summary>
+		/// The device's menu bar is 26 pixels high at 96 dpi.
+		/// </summary>
+		public DialogBase()
+		{
+			LogicalPixel = new System.Drawing.Size(GetLogicalPixelX(), GetLogicalPixelY());
+			DisplayExpand = LogicalPixel.Width / 96;
+			ToolBarHeight = 26 * LogicalPixel.Height / 96;
+		}
 
 		[DllImport("coredll.dll", EntryPoint="GetDeviceCaps")]
 		private static extern int GetDeviceCaps(IntPtr hdc , int nIndex);

@@ -211,9 +211,9 @@ namespace SybeVo.Windows.Forms{
 			FolderList.Nodes[0].Nodes.Add(@"dummy");
 			FolderList.Nodes[0].Expand();
 			FocusToInitialFolder(initialPath);
-			// For "\" FocusToInitialFolder selects nothing, so the root node is selected
+			// For the root FocusToInitialFolder selects nothing, so the root node is selected
 			// explicitly.
-			if(initialPath.Equals(@"\")){
+			if(new DirectoryInfo(initialPath).FullName.Equals(Path.DirectorySeparatorChar.ToString())){
 				FolderList.SelectedNode = FolderList.Nodes[0];
 			}
 			FolderList.Focus();
@@ -512,10 +512,10 @@ namespace SybeVo.Windows.Forms{
 		protected string PathReplace(System.Windows.Forms.TreeNode node){
 			// The root label plus an optional backslash is stripped from FullPath. For example,
 			// with label "Device", "Device\Temp\A" becomes "Temp\A", which is then joined to the
-			// root as "\Temp\A". The label is escaped, so regex characters in it are matched
-			// literally.
+			// root as "\Temp\A" (the tree's separators become the file system's). The label is
+			// escaped, so regex characters in it are matched literally.
 			Regex re = new Regex(string.Format(@"^{0}\\?",Regex.Escape(this.InternalRootLabel)));
-			string path = re.Replace(node.FullPath,string.Empty);
+			string path = re.Replace(node.FullPath,string.Empty).Replace(FolderList.PathSeparator,Path.DirectorySeparatorChar.ToString());
 			if(this.SelectedPathAsRoot){
 				path = Path.Combine(this.InternalRootPath,path);
 			}else{

@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Microsoft.WindowsCE.Forms;
 using System.IO;
 using System.Collections;
 
@@ -685,7 +684,7 @@ namespace SybeVo.Windows.Forms
             catch { return UpFolder(); }
         }
 
-        protected void UpdateFolderList()
+        protected virtual void UpdateFolderList()
         {
             FolderList.BeginUpdate();
             Cursor.Current = Cursors.WaitCursor;

@@ -3,7 +3,6 @@
 using System;
 using System.IO;
 using System.Windows.Forms;
-using Microsoft.WindowsCE.Forms;
 using SybeVo.WMDevice.Subset;
 
 #endregion Using
@@ -73,6 +72,15 @@ namespace SybeVo.Windows.Forms
             this.watcher.Renamed += new OpenNETCF.IO.RenamedEventHandler(this.OnRenamed);
         }
 
+
+        /// <summary>
+        /// The watcher follows the folder that the list shows.
+        /// </summary>
+        protected override void UpdateFolderList()
+        {
+            this.watcher.Path = fs.Location;
+            base.UpdateFolderList();
+        }
 
         private void OnChanged(object source, OpenNETCF.IO.FileSystemEventArgs e)
         {
@@ -159,7 +167,7 @@ namespace SybeVo.Windows.Forms
             else
                 entry = new DirectoryInfo(this.GetSelectedItemPath());
             if (this.DeleteEntry(ref entry))
-                this.AutoSelectFileName = this.FolderList.Items[selIdx - 1].SubItems[0].Text;
+                this.AutoSelectFileName = this.FolderList.Items[Math.Max(selIdx - 1, 0)].SubItems[0].Text;
 			else
                 this.FolderList_SetFocus(selIdx);
         }

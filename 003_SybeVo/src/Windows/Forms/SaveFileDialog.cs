@@ -2,7 +2,6 @@
 
 using System.IO;
 using System.Windows.Forms;
-using Microsoft.WindowsCE.Forms;
 using SybeVo.WMDevice.Subset;
 
 #endregion Using
