@@ -78,16 +78,20 @@ namespace OpenNETCF.IO
         public bool EnableRaisingEvents
         {
             get { return watcher.EnableRaisingEvents; }
-            set { watcher.EnableRaisingEvents = value && watcher.Path.Length > 0; enabled = value; }
+            set
+            {
+                enabled = value;
+                if (!disposed) watcher.EnableRaisingEvents = value && watcher.Path.Length > 0;
+            }
         }
-        private bool enabled;
+        private bool enabled, disposed;
 
         public string Path
         {
             get { return watcher.Path; }
             set
             {
-                if (value == watcher.Path)
+                if (disposed || value == watcher.Path)
                     return;
                 watcher.Path = value;
                 watcher.EnableRaisingEvents = enabled;
@@ -106,6 +110,9 @@ namespace OpenNETCF.IO
 
         public void Dispose()
         {
+            if (disposed)
+                return;
+            disposed = true;
             watcher.EnableRaisingEvents = false;
             watcher.Dispose();
             owner.Dispose();
