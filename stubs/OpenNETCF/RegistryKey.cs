@@ -4,7 +4,7 @@ using System;
 
 namespace OpenNETCF.Win32
 {
-    public sealed class RegistryKey : IDisposable
+    public sealed class RegistryKey
     {
         private Microsoft.Win32.RegistryKey key;
 
@@ -42,11 +42,6 @@ namespace OpenNETCF.Win32
         public void Close()
         {
             key.Close();
-        }
-
-        public void Dispose()
-        {
-            Close();
         }
     }
 }

@@ -16,7 +16,6 @@ namespace SybeVo.GetFileInfo
 		[Flags]
 		public enum SHGFI : uint
 		{
-			LargeIcon = 0x000,
 			SmallIcon = 0x001,
 			OpenIcon = 0x002,
 			UseFileAttributes = 0x010,
