@@ -25,6 +25,7 @@ static class Example
                     ? new FolderBrowserDialog() : new FolderBrowserDialogPPC();
                 DialogResult result = folder.ShowDialog();
                 Console.WriteLine(result == DialogResult.OK ? folder.SelectedPath : "cancelled");
+                folder.Dispose();
                 return 0;
             case "strings":
                 for (int i = 2; i < args.Length; i++)
@@ -42,6 +43,7 @@ static class Example
     {
         DialogResult result = dialog.ShowDialog();
         Console.WriteLine(result == DialogResult.OK ? dialog.FileName : "cancelled");
+        dialog.Dispose();
         return 0;
     }
 }
