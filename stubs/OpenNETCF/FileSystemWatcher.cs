@@ -81,17 +81,23 @@ namespace OpenNETCF.IO
             set
             {
                 enabled = value;
-                if (!disposed) watcher.EnableRaisingEvents = value && watcher.Path.Length > 0;
+                if (!disposed) watcher.EnableRaisingEvents = value && path.Length > 0 && watcher.Path == path;
             }
         }
         private bool enabled, disposed;
+        private string path = string.Empty;
 
+        /// <summary>A folder that does not exist is taken too: no events come until one that does is set.</summary>
         public string Path
         {
-            get { return watcher.Path; }
+            get { return path; }
             set
             {
-                if (disposed || value == watcher.Path)
+                if (disposed || value == path)
+                    return;
+                path = value;
+                watcher.EnableRaisingEvents = false;
+                if (!System.IO.Directory.Exists(value))
                     return;
                 watcher.Path = value;
                 watcher.EnableRaisingEvents = enabled;

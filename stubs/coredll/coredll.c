@@ -9,6 +9,7 @@
  *   COREDLL_OEMINFO   the device's OEM name (default empty)
  *   COREDLL_DPI       the screen's dpi (default 96; 192 for a VGA device)
  */
+#define _GNU_SOURCE
 #include <dlfcn.h>
 #include <errno.h>
 #include <stdint.h>
@@ -26,9 +27,17 @@ static uint32_t rd32(const uint8_t *p) { return rd16(p) | rd16(p + 2) << 16; }
 
 static uint32_t image_size(const uint8_t *base) { return rd32(base + rd32(base + 0x3c) + 24 + 56); }
 
+/* A name that does not open as given is looked for beside this library, that is in the program's
+ * folder, where the device finds a bare name. */
 void *LoadLibrary(const char *path)
 {
     FILE *f = fopen(path, "rb");
+    Dl_info self;
+    char beside[4096];
+    if (!f && dladdr((void *)LoadLibrary, &self) && strrchr(self.dli_fname, '/')) {
+        snprintf(beside, sizeof beside, "%.*s/%s", (int)(strrchr(self.dli_fname, '/') - self.dli_fname), self.dli_fname, path);
+        f = fopen(beside, "rb");
+    }
     if (!f) return NULL;
     fseek(f, 0, SEEK_END);
     long len = ftell(f);

@@ -103,6 +103,19 @@ public class FileDialogTests : IDisposable
     }
 
     [Fact]
+    public void AMissingStartFolderGoesUpToOneThatExists()
+    {
+        string missing = Path.Combine(root, "none", "deeper");
+        OpenFileDialog dialog = new OpenFileDialogPPC { InitialDirectory = missing };
+        ui.Run(dialog, () =>
+        {
+            Assert.Equal(root, Label(dialog));
+            Assert.Equal(new[] { "..", "a dir", "b dir", "app.exe", "big.txt", "small.txt" }, Column(dialog, 0));
+        });
+        Assert.Equal(new[] { "'" + missing + "' could not be found.  Make sure that the correct path and file name are given." }, ui.Texts);
+    }
+
+    [Fact]
     public void FilterShowsTheSelectedFileType()
     {
         OpenFileDialog dialog = Make(new OpenFileDialog());

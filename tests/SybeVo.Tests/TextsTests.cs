@@ -12,17 +12,21 @@ using Xunit;
 public class TextsTests : IDisposable
 {
     private readonly CultureInfo culture = Thread.CurrentThread.CurrentCulture;
-    private const string Mui = "FileDialog.dll.0411.mui";
+    private readonly string folder = Environment.CurrentDirectory;
+    private static readonly string Here = AppDomain.CurrentDomain.BaseDirectory;
+    private static readonly string Mui = Path.Combine(Here, "FileDialog.dll.0411.mui");
 
+    /// <summary>The language file lies beside the assembly, as on the device, not in the current folder.</summary>
     public TextsTests()
     {
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory;
+        Environment.CurrentDirectory = Path.GetTempPath();
         Thread.CurrentThread.CurrentCulture = new CultureInfo("ja-JP");
     }
 
     public void Dispose()
     {
         Thread.CurrentThread.CurrentCulture = culture;
+        Environment.CurrentDirectory = folder;
         File.Delete(Mui);
     }
 
@@ -32,7 +36,7 @@ public class TextsTests : IDisposable
     [InlineData("texts-short.dll", "Open", "Save As")]
     public void TextsComeFromACompleteLanguageFile(string file, string open, string saveAs)
     {
-        if (file != null) File.Copy(file, Mui, true);
+        if (file != null) File.Copy(Path.Combine(Here, file), Mui, true);
         Assert.Equal(open, new OpenFileDialog().Text);
         Assert.Equal(saveAs, new SaveFileDialog().Text);
     }

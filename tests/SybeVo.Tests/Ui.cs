@@ -19,14 +19,16 @@ class Ui
     {
         Exception failure = null;
         int next = 0, idle = 0;
-        bool busy = false;
+        bool busy = false, shown = false;
+        // The steps begin once the dialog has loaded (its start may show a message first).
+        dialog.Shown += (s, e) => shown = true;
         // Two timers: a timer does not tick again while its own Tick runs a nested dialog.
         Timer timer = new Timer { Interval = 50 }, answerer = new Timer { Interval = 50 };
         answerer.Tick += (s, e) => Answer(dialog);
         answerer.Start();
         timer.Tick += (s, e) =>
         {
-            if (busy) return;
+            if (busy || !shown) return;
             busy = true;
             try
             {
