@@ -162,8 +162,10 @@ public class FileDialogTests : IDisposable
         OpenFileDialog dialog = Make(new OpenFileDialog());
         ui.Run(dialog, () =>
         {
+            List(dialog).Items[3].Selected = true;
             Ui.Call(dialog, "FolderList_ColumnClick", dialog, new ColumnClickEventArgs(1));
             Assert.Equal(new[] { "a dir", "b dir", "big.txt", "small.txt", "app.exe" }, Column(dialog, 0));
+            Assert.Equal(new[] { 0 }, List(dialog).SelectedIndices.Cast<int>());
             Ui.Call(dialog, "FolderList_ColumnClick", dialog, new ColumnClickEventArgs(1));
             Assert.Equal(new[] { "a dir", "b dir", "app.exe", "small.txt", "big.txt" }, Column(dialog, 0));
             Ui.Call(dialog, "FolderList_ColumnClick", dialog, new ColumnClickEventArgs(0));
@@ -231,6 +233,37 @@ public class FileDialogTests : IDisposable
         });
         Assert.Equal(2, ui.Texts.Count);
         Assert.StartsWith("Are you sure you want to delete it?", ui.Texts[0]);
+    }
+
+    [Fact]
+    public void DeleteSelectsTheRowAboveByItsWholeName()
+    {
+        File.WriteAllText(Path.Combine(root, "ig.txt"), "");
+        OpenFileDialog dialog = Make(new OpenFileDialog());
+        ui.Answers.Enqueue(DialogResult.Yes);
+        ui.Run(dialog, () =>
+        {
+            List(dialog).Items.Cast<ListViewItem>().First(i => i.Text == "small.txt").Selected = true;
+            Ui.Click(dialog, "MenuDelete_Click");
+            Ui.Click(dialog, "MenuReload_Click");
+            Assert.Equal("ig.txt", List(dialog).SelectedItems[0].Text);
+        });
+    }
+
+    [Fact]
+    public void ARightClickSelectsTheRowWithoutOpeningIt()
+    {
+        OpenFileDialog dialog = Make(new OpenFileDialogPPC());
+        Assert.Equal(DialogResult.OK, ui.Run(dialog, () =>
+        {
+            Ui.Call(List(dialog), "OnMouseDown", new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0));
+            Activate(dialog, "big.txt");
+            Ui.Call(List(dialog), "OnMouseUp", new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0));
+            Assert.Equal(DialogResult.None, dialog.DialogResult);
+            Ui.Call(List(dialog), "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0));
+            Activate(dialog, "big.txt");
+        }));
+        Assert.Equal(Path.Combine(root, "big.txt"), dialog.FileName);
     }
 
     [Fact]

@@ -108,13 +108,15 @@ public class FolderBrowserDialogTests : IDisposable
     public void NewFolderDeleteRenameReload()
     {
         FolderBrowserDialog dialog = Rooted(new FolderBrowserDialogPPC());
+        dialog.AlternativeRootLabel = "Scratch";
+        ui.Answers.Enqueue(DialogResult.Yes);
         ui.Answers.Enqueue(DialogResult.Yes);
         ui.OnDialog = rename =>
         {
             ((TextBox)Ui.Get(rename, "NewFileName")).Text = "renamed";
             Ui.Click(rename, "MenuAction_Click");
         };
-        ui.Run(dialog, () =>
+        Assert.Equal(DialogResult.OK, ui.Run(dialog, () =>
         {
             TreeNode top = Tree(dialog).Nodes[0];
             Tree(dialog).SelectedNode = top;
@@ -132,8 +134,14 @@ public class FolderBrowserDialogTests : IDisposable
         }, () =>
         {
             Assert.True(Directory.Exists(Path.Combine(root, "renamed")));
-        });
-        Assert.Single(ui.Texts);
+            Tree(dialog).Nodes[0].Nodes[0].Expand();
+            Tree(dialog).SelectedNode = Tree(dialog).Nodes[0].Nodes[0].Nodes[0];
+            Ui.Click(dialog, "MenuDelete_Click");
+            Ui.Click(dialog, "MenuAction_Click");
+        }));
+        Assert.Equal(2, ui.Texts.Count);
+        Assert.False(Directory.Exists(Path.Combine(root, "a dir", "inner")));
+        Assert.Equal(Path.Combine(root, "a dir"), dialog.SelectedPath);
         FolderBrowserDialog reload = new FolderBrowserDialog { SelectedPath = Path.Combine(root, "a dir") };
         ui.Run(reload, () =>
         {

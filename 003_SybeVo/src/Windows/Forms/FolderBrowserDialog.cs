@@ -472,17 +472,20 @@ namespace SybeVo.Windows.Forms{
 		/// <param name="sender">objectオブジェクト</param>
 		/// <param name="e">EventArgsオブジェクト</param>
 		protected void MenuDelete_Click(object sender,System.EventArgs e){
-			// This only guards the root when it shows the default device name. An alternative root
-			// label is not caught by this check.
-			if(FolderList.SelectedNode.Text.Equals(DefaultDeviceName)){
+			// The root node itself is never deleted, whatever its label.
+			if(FolderList.SelectedNode.Equals(FolderList.Nodes[0])){
 				return;				// 選択したフォルダがデバイスの場合何もしない
 			}
 
 			FileSystemInfo Infomation  = new System.IO.DirectoryInfo(PathReplace(FolderList.SelectedNode));
 			if(DeleteEntry(ref Infomation)){
 				// The node is removed only after DeleteEntry reports success, so a failed delete
-				// leaves the tree unchanged.
-				FolderList.SelectedNode.Remove();
+				// leaves the tree unchanged. As on the device, the next sibling, or else the parent,
+				// is selected then.
+				TreeNode deleted = FolderList.SelectedNode;
+				TreeNode next = deleted.NextNode != null ? deleted.NextNode : deleted.Parent;
+				deleted.Remove();
+				FolderList.SelectedNode = next;
 			}
 		}
 

@@ -180,8 +180,12 @@ namespace SybeVo.Windows.Forms
             this.FolderList.View = View.Details;
             this.FolderList.Activation = ItemActivation.OneClick;
             this.FolderList.FullRowSelect = true;
+            // The device's list holds one selected row; the desktop's would hold several.
+            this.FolderList.MultiSelect = false;
 
             this.FolderList.ItemActivate += new EventHandler(this.FolderList_ItemActivate);
+            this.FolderList.MouseDown += new MouseEventHandler(this.FolderList_MouseDown);
+            this.FolderList.MouseUp += new MouseEventHandler(this.FolderList_MouseUp);
             this.FolderList.ColumnClick += new ColumnClickEventHandler(this.FolderList_ColumnClick);
             this.FolderList.KeyDown += new KeyEventHandler(this.FolderList_KeyDown);
             this.FolderList.Font = new Font(FontFamily.GenericSansSerif, 9, FontStyle.Regular);
@@ -554,9 +558,22 @@ namespace SybeVo.Windows.Forms
                 }
             }
         }
+        /// <summary>
+        /// On the device tap-and-hold selects a row and opens the context menu without opening the
+        /// row; the desktop's list also activates the row for the right button, before its MouseUp.
+        /// </summary>
+        private bool rightButtonDown = false;
+        private void FolderList_MouseDown(object sender, MouseEventArgs e)
+        {
+            this.rightButtonDown = e.Button == MouseButtons.Right;
+        }
+        private void FolderList_MouseUp(object sender, MouseEventArgs e)
+        {
+            this.rightButtonDown = false;
+        }
         protected virtual void FolderList_ItemActivate(object sender, EventArgs e)
         {
-            if (!this.FolderList_TrueFocus()) return;
+            if (!this.FolderList_TrueFocus() || this.rightButtonDown) return;
 
             // Click Shortcut [..]
             if (this.FolderList_SelectedItem_IsUpFolder())
@@ -897,11 +914,10 @@ namespace SybeVo.Windows.Forms
         {
             for (int i = 0; i < this.FolderList.Items.Count; i++)
             {
-                // The escaped name is matched anywhere in the entry, ignoring case, so the first
-                // entry that contains it wins. For example, "a.txt" also matches "data.txt". When
-                // nothing matches, row 0 is returned.
+                // The escaped name must match the whole entry name, ignoring case. When nothing
+                // matches, row 0 is returned.
                 if (System.Text.RegularExpressions.Regex.IsMatch(
-                    this.FolderList.Items[i].SubItems[0].Text, string.Format("{0}", System.Text.RegularExpressions.Regex.Escape(entryName)),
+                    this.FolderList.Items[i].SubItems[0].Text, string.Format("^{0}$", System.Text.RegularExpressions.Regex.Escape(entryName)),
                     System.Text.RegularExpressions.RegexOptions.IgnoreCase))
                 {
                     return i;
