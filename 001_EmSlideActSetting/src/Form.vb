@@ -146,7 +146,7 @@ Public Class Form
             ofd.ReadFolder = True
             ofd.IconVisible = True
 
-            If ofd.ShowDialog <> DialogResult.None Then
+            If ofd.ShowDialog = DialogResult.OK Then
                 txt_ViewStyle.Text = ofd.FileName
             End If
 
@@ -171,7 +171,7 @@ Public Class Form
             ofd.ReadFolder = True
             ofd.IconVisible = True
 
-            If ofd.ShowDialog <> DialogResult.None Then
+            If ofd.ShowDialog = DialogResult.OK Then
                 txt_ControlStyle.Text = ofd.FileName
             End If
 
@@ -196,7 +196,7 @@ Public Class Form
             ofd.ReadFolder = True
             ofd.IconVisible = True
 
-            If ofd.ShowDialog <> DialogResult.None Then
+            If ofd.ShowDialog = DialogResult.OK Then
                 txt_InputStyle.Text = ofd.FileName
             End If
 

@@ -100,7 +100,7 @@ Public Class FormTests
     <InlineData("btn_ViewStyle_Click", "txt_ViewStyle")>
     <InlineData("btn_ControlStyle_Click", "txt_ControlStyle")>
     <InlineData("btn_InputStyle_Click", "txt_InputStyle")>
-    Public Sub BrowsePutsTheChosenProgramIntoItsField(handler As String, box As String)
+    Public Sub BrowsePutsTheChosenProgramIntoItsFieldAndCancelKeepsIt(handler As String, box As String)
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "emslideact-browse")
         IO.Directory.CreateDirectory(folder)
         Dim program As String = IO.Path.Combine(folder, "app.exe")
@@ -114,6 +114,9 @@ Public Class FormTests
                                  CType(Field(dialog, "FileNameDisplay"), TextBox).Text = program
                                  dialog.GetType().GetMethod("MenuAction_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog, {dialog, EventArgs.Empty})
                              End Sub
+            Click(form, handler)
+            ' Browsing again and cancelling keeps the field.
+            boxes.OnDialog = Sub(dialog As System.Windows.Forms.Form) dialog.GetType().GetMethod("MenuCancel_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog, {dialog, EventArgs.Empty})
             Click(form, handler)
         End Using
         Assert.Equal("OpenFileDialogPPC プログラム(*.exe)", shown)
