@@ -95,6 +95,20 @@ public class FileDialogTests : IDisposable
     }
 
     [Fact]
+    public void TheConfinedRootKeepsOutItsParentAndASiblingThatStartsWithItsName()
+    {
+        OpenFileDialog dialog = Make(new OpenFileDialogPPC());
+        ui.Run(dialog, () =>
+        {
+            object fs = Ui.Get(dialog, "fs");
+            System.Reflection.PropertyInfo location = fs.GetType().GetProperty("Location");
+            foreach (string outside in new[] { Path.Combine(root, "a dir", "..", ".."), root + "2" })
+                Assert.IsType<ArgumentException>(Assert.Throws<System.Reflection.TargetInvocationException>(() => location.SetValue(fs, outside)).InnerException);
+            Assert.Equal(root, location.GetValue(fs));
+        });
+    }
+
+    [Fact]
     public void AMissingRootEndsTheDialog()
     {
         OpenFileDialog dialog = new OpenFileDialog { InitialDirectory = Path.Combine(root, "none"), InitialDirectoryAsRoot = true };
@@ -245,7 +259,6 @@ public class FileDialogTests : IDisposable
         {
             List(dialog).Items.Cast<ListViewItem>().First(i => i.Text == "small.txt").Selected = true;
             Ui.Click(dialog, "MenuDelete_Click");
-            Ui.Click(dialog, "MenuReload_Click");
             Assert.Equal("ig.txt", List(dialog).SelectedItems[0].Text);
         });
     }

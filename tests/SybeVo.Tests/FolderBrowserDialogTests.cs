@@ -83,6 +83,12 @@ public class FolderBrowserDialogTests : IDisposable
         FolderBrowserDialog cancelled = Rooted(new FolderBrowserDialog());
         ui.Run(cancelled, () => Ui.Click(cancelled, "MenuCancel_Click"));
         Assert.Equal(root, cancelled.SelectedPath);
+
+        // The start is the root itself, though a folder inside is named like the root path's first part.
+        Directory.CreateDirectory(Path.Combine(root, root.Split(Path.DirectorySeparatorChar)[1]));
+        FolderBrowserDialog rooted = Rooted(new FolderBrowserDialog());
+        ui.Run(rooted, () => Ui.Click(rooted, "MenuAction_Click"));
+        Assert.Equal(root, rooted.SelectedPath);
     }
 
     [Theory]
@@ -121,6 +127,7 @@ public class FolderBrowserDialogTests : IDisposable
             TreeNode top = Tree(dialog).Nodes[0];
             Tree(dialog).SelectedNode = top;
             Ui.Click(dialog, "MenuDelete_Click");
+            Ui.Click(dialog, "MenuRename_Click");
             Ui.Click(dialog, "MenuNewFolder_Click");
             Assert.Equal("New Folder", Tree(dialog).SelectedNode.Text);
             Assert.True(Directory.Exists(Path.Combine(root, "New Folder")));

@@ -228,6 +228,8 @@ namespace SybeVo.Windows.Forms
 				}
 				catch
 				{
+					// Icons added before the failure would shift the 16 px set's indexes.
+					this.SmallIconImage.Images.Clear();
 					Read16pxIcons( this.SmallIconImage );
 				}
 			}
@@ -239,6 +241,8 @@ namespace SybeVo.Windows.Forms
 				}
 				catch
 				{
+					// Icons added before the failure would shift the 16 px set's indexes.
+					this.SmallIconImage.Images.Clear();
 					Read16pxIcons( this.SmallIconImage );
 				}
 			}

@@ -211,9 +211,9 @@ namespace SybeVo.Windows.Forms{
 			FolderList.Nodes[0].Nodes.Add(@"dummy");
 			FolderList.Nodes[0].Expand();
 			FocusToInitialFolder(initialPath);
-			// For the root FocusToInitialFolder selects nothing, so the root node is selected
-			// explicitly.
-			if(new DirectoryInfo(initialPath).FullName.Equals(Path.DirectorySeparatorChar.ToString())){
+			// For the root (the device's, or SelectedPath when it is the root) FocusToInitialFolder
+			// selects nothing, so the root node is selected explicitly.
+			if(this.SelectedPathAsRoot || new DirectoryInfo(initialPath).FullName.Equals(Path.DirectorySeparatorChar.ToString())){
 				FolderList.SelectedNode = FolderList.Nodes[0];
 			}
 			FolderList.Focus();
@@ -309,11 +309,14 @@ namespace SybeVo.Windows.Forms{
 						tn.ImageIndex = 0;
 						tn.SelectedImageIndex = 0;
 					}
-					if (p.GetDirectories().Length > 0){
-						// A placeholder child is added only when the folder has subfolders, so the
-						// expand mark shows without reading deeper levels until the user opens
-						// this node.
-						tn.Nodes.Add(@"dummy");
+					try{
+						if (p.GetDirectories().Length > 0){
+							// A placeholder child is added only when the folder has subfolders, so the
+							// expand mark shows without reading deeper levels until the user opens
+							// this node. A folder that cannot be read gets none.
+							tn.Nodes.Add(@"dummy");
+						}
+					}catch{
 					}
 				}
 			}catch{
@@ -334,7 +337,8 @@ namespace SybeVo.Windows.Forms{
 			try{
 				if(new DirectoryInfo(path).Exists){
 					TreeNode n = FolderList.Nodes[0];
-					string[] directories = path.Split(Path.DirectorySeparatorChar);
+					// Under a SelectedPath root only the part below that root is looked up.
+					string[] directories = (this.SelectedPathAsRoot ? path.Substring(this.InternalRootPath.Length) : path).Split(Path.DirectorySeparatorChar);
 					foreach(string p in directories){
 						// Splitting "\Temp\A" yields "", "Temp", "A", so empty segments are
 						// skipped. Once SearchNode misses, n is an empty detached node, and its
@@ -495,6 +499,10 @@ namespace SybeVo.Windows.Forms{
 		/// <param name="sender">objectオブジェクト</param>
 		/// <param name="e">EventArgsオブジェクト</param>
 		protected void MenuRename_Click(object sender,System.EventArgs e){
+			// The root node is never renamed, as it is never deleted.
+			if(FolderList.SelectedNode.Equals(FolderList.Nodes[0])){
+				return;
+			}
 			string ct = FolderList.SelectedNode.Text;
 			FileSystemInfo Infomation = new DirectoryInfo(PathReplace(FolderList.SelectedNode));
 			if(RenameEntry(ref Infomation)){

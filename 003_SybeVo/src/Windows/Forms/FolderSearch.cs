@@ -72,7 +72,8 @@ namespace SybeVo.Windows.Forms
         /// <returns></returns>
         public static bool IsIncludePath(string rootPath, string path)
         {
-            return Regex.IsMatch(path, String.Format("^{0}", Regex.Escape(rootPath)), RegexOptions.IgnoreCase);
+            // The root must end there or be followed by a separator, so \Temp2 is not inside \Temp.
+            return Regex.IsMatch(path, String.Format("^{0}((?<={1})|{1}|$)", Regex.Escape(rootPath), Regex.Escape(Path.DirectorySeparatorChar.ToString())), RegexOptions.IgnoreCase);
         }
 
         /// <summary>
@@ -96,7 +97,7 @@ namespace SybeVo.Windows.Forms
             if (Regex.IsMatch(path, String.Format(@"^\w+{0}{1}{1}$", Path.VolumeSeparatorChar, Path.DirectorySeparatorChar), RegexOptions.IgnoreCase))
                 return RootFolderType.RootWithVolume;
 
-            if (Regex.IsMatch(path, String.Format(@"^{0}{0}{0}{0}\w+{0}{0}\w+$", Path.DirectorySeparatorChar), RegexOptions.IgnoreCase))
+            if (Regex.IsMatch(path, String.Format(@"^{0}{0}{0}{0}[^{0}{0}]+{0}{0}\w+$", Path.DirectorySeparatorChar), RegexOptions.IgnoreCase))
                 return RootFolderType.UNCRoot;
             else
                 return RootFolderType.NotRoot;
@@ -123,7 +124,7 @@ namespace SybeVo.Windows.Forms
             if (Regex.IsMatch(path, String.Format(@"^\w+{0}{1}{1}$", Path.VolumeSeparatorChar, Path.DirectorySeparatorChar), RegexOptions.IgnoreCase))
                 return true;
 
-            if (Regex.IsMatch(path, String.Format(@"^{0}{0}{0}{0}\w+{0}{0}\w+$", Path.DirectorySeparatorChar), RegexOptions.IgnoreCase))
+            if (Regex.IsMatch(path, String.Format(@"^{0}{0}{0}{0}[^{0}{0}]+{0}{0}\w+$", Path.DirectorySeparatorChar), RegexOptions.IgnoreCase))
                 return true;
             
            return false;
@@ -204,7 +205,7 @@ namespace SybeVo.Windows.Forms
             double size = (double)paramBytes;
             for (int i = 0; i < SizeUnit.Length; ++i)
             {
-                if (size < 1024)
+                if (size < 1024 || i == SizeUnit.Length - 1)
                     return String.Format("{0} {1}", size.ToString(), SizeUnit[i]);
                 else
                     size = System.Math.Round(size / 1024, 2);
@@ -412,11 +413,13 @@ namespace SybeVo.Windows.Forms
             }
             set
             {
-                if (RootFolderPath.Length > 0 && !IsIncludePath(RootFolderPath, value))
+                // The full path, with any ".." resolved, is what must lie inside the root.
+                string fullPath = new DirectoryInfo(value).FullName;
+                if (RootFolderPath.Length > 0 && !IsIncludePath(new DirectoryInfo(RootFolderPath).FullName, fullPath))
                     throw new System.ArgumentException();
                 else
                 {
-                    this.location = new DirectoryInfo(value).FullName;
+                    this.location = fullPath;
 
                     if (!new DirectoryInfo(Location).Exists)
                         throw new System.IO.DirectoryNotFoundException();

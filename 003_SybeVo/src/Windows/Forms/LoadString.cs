@@ -323,12 +323,12 @@ namespace SybeVo.Windows.Forms
 																	   new ReadDLLResources.LoadMenuStringsParameter(4184,21004)
 																   };
 				// LoadMenuStrings adds one entry per parameter, empty when the item is missing, so
-				// this length check passes even if both are empty.
+				// an empty entry keeps the English default.
 				res = ReadDLLResources.LoadMenuStrings(dllname, param);
 				if(res.Length > 1)
 				{
-					Back = res[0];
-					Refresh = res[1];
+					if(res[0].Length > 0) Back = res[0];
+					if(res[1].Length > 0) Refresh = res[1];
 				}
 
 				dllname = "officeres.dll";

@@ -487,6 +487,7 @@ namespace SybeVo.Windows.Forms
                 this.UpdateFolderList();
                 if (this.FolderList.Items.Count > 0)
                     this.AutoSelectFileName = this.FolderList.Items[Math.Max(defaultIndex - 1, 0)].SubItems[0].Text;
+                this.FolderList_SetAutoFocus();
             }
             else this.FolderList_SetFocus(defaultIndex);
         }

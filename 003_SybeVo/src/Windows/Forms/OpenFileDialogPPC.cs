@@ -123,6 +123,8 @@ namespace SybeVo.Windows.Forms
         protected override void Form_Closing(object sender, System.ComponentModel.CancelEventArgs e)
         {            
             base.Form_Closing(sender, e);
+            // A close that the base cancelled leaves the dialog open, and its list still refreshing.
+            if (e.Cancel) return;
 
             this.watcher.EnableRaisingEvents = false;
             this.watcher.Dispose();           
