@@ -48,12 +48,12 @@ Public Class Form
             ' overwritten on every save.
             reg = Registry.CurrentUser.CreateSubKey("Software\EmSlideAct")
             ' Text is trimmed before saving, so blank fields are stored as empty strings.
-            reg.SetValue("Program0", txt_ViewStyle.Text.ToString.Trim)
-            reg.SetValue("Option0", txt_ViewStyleParam.Text.ToString.Trim)
-            reg.SetValue("Program1", txt_ControlStyle.Text.ToString.Trim)
-            reg.SetValue("Option1", txt_ControlStyleParam.Text.ToString.Trim)
-            reg.SetValue("Program2", txt_InputStyle.Text.ToString.Trim)
-            reg.SetValue("Option2", txt_InputStyleParam.Text.ToString.Trim)
+            reg.SetValue("Program0", txt_ViewStyle.Text.Trim)
+            reg.SetValue("Option0", txt_ViewStyleParam.Text.Trim)
+            reg.SetValue("Program1", txt_ControlStyle.Text.Trim)
+            reg.SetValue("Option1", txt_ControlStyleParam.Text.Trim)
+            reg.SetValue("Program2", txt_InputStyle.Text.Trim)
+            reg.SetValue("Option2", txt_InputStyleParam.Text.Trim)
             reg.Close()
 
             MessageBox.Show("正常に設定されました", "設定完了", _
@@ -212,7 +212,7 @@ Public Class Form
 
     Public Sub ErrorLog(ByVal mes As String)
         ' The log path is the folder of the running assembly plus errorlog.txt.
-        Dim fileName As String = Me.GetAssmblyDirecrtory + "\errorlog.txt"
+        Dim fileName As String = Me.GetAssemblyDirectory + "\errorlog.txt"
 
         ' The log is written only when errorlog.txt already exists beside the executable.
         ' Otherwise errors are shown but not recorded.
@@ -236,7 +236,7 @@ Public Class Form
     ''' <summary>
     ''' アセンブリの実行ファイルのフォルダを取得する
     ''' </summary>
-    Public Function GetAssmblyDirecrtory() As String
+    Public Function GetAssemblyDirectory() As String
         'アセンブリの読み込み
         Dim executingAssembly As System.Reflection.Assembly = _
             System.Reflection.Assembly.GetExecutingAssembly

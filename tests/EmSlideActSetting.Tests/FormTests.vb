@@ -127,7 +127,7 @@ Public Class FormTests
     <Fact>
     Public Sub ErrorsAreShownAndLoggedWhenTheLogExists()
         Dim form As EmSlideActSetting.Form = Open()
-        Dim log As String = IO.Path.Combine(form.GetAssmblyDirecrtory(), "errorlog.txt")
+        Dim log As String = IO.Path.Combine(form.GetAssemblyDirectory(), "errorlog.txt")
         form.Close()
         IO.File.WriteAllText(log, "")
         Try
