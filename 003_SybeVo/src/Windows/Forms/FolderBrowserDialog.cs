@@ -223,8 +223,7 @@ namespace SybeVo.Windows.Forms{
 			// Both OK and None write back the selected node's path. Cancel and Abort leave
 			// SelectedPath as it was set.
 			if(this.DialogResult == System.Windows.Forms.DialogResult.OK || this.DialogResult == System.Windows.Forms.DialogResult.None){
-				string line = PathReplace(FolderList.SelectedNode);
-				this.SelectedPath = line;
+				this.SelectedPath = PathReplace(FolderList.SelectedNode);
 			}
 		}
 
@@ -302,7 +301,7 @@ namespace SybeVo.Windows.Forms{
 					selectedNode.Nodes.Add(tn);
 					// Folders with the Temporary attribute get icon 2 instead of the plain folder
 					// icon.
-					if (((int)p.Attributes & (int)FileAttributes.Temporary) == (int)FileAttributes.Temporary){
+					if ((p.Attributes & FileAttributes.Temporary) == FileAttributes.Temporary){
 						tn.ImageIndex = 2;
 						tn.SelectedImageIndex = 2;
 					}else{
@@ -481,8 +480,8 @@ namespace SybeVo.Windows.Forms{
 				return;				// 選択したフォルダがデバイスの場合何もしない
 			}
 
-			FileSystemInfo Infomation  = new System.IO.DirectoryInfo(PathReplace(FolderList.SelectedNode));
-			if(DeleteEntry(ref Infomation)){
+			FileSystemInfo entry = new System.IO.DirectoryInfo(PathReplace(FolderList.SelectedNode));
+			if(DeleteEntry(ref entry)){
 				// The node is removed only after DeleteEntry reports success, so a failed delete
 				// leaves the tree unchanged. As on the device, the next sibling, or else the parent,
 				// is selected then.
@@ -503,12 +502,11 @@ namespace SybeVo.Windows.Forms{
 			if(FolderList.SelectedNode.Equals(FolderList.Nodes[0])){
 				return;
 			}
-			string ct = FolderList.SelectedNode.Text;
-			FileSystemInfo Infomation = new DirectoryInfo(PathReplace(FolderList.SelectedNode));
-			if(RenameEntry(ref Infomation)){
+			FileSystemInfo entry = new DirectoryInfo(PathReplace(FolderList.SelectedNode));
+			if(RenameEntry(ref entry)){
 				// The node text is updated from the renamed entry's name, since the rename may
 				// yield a different name than typed.
-				FolderList.SelectedNode.Text = Infomation.Name;
+				FolderList.SelectedNode.Text = entry.Name;
 			}
 		}
 
