@@ -11,7 +11,7 @@ namespace SybeVo.WMDevice.Subset
     public sealed class PlatformInfo
     {
         /// <summary>
-        /// プラットフォーム情報を取得するときにweinCEに送る決まり事です。
+        /// プラットフォーム情報を取得するときにWinCEに送る決まり事です。
         /// </summary>
         private const uint SPI_GETPLATFORMTYPE = 257;
         /// <summary>
@@ -134,7 +134,7 @@ namespace SybeVo.WMDevice.Subset
 			}
 			// Decodes all 128 bytes as UTF-16, so the result can carry trailing null characters
 			// after the text.
-			return Encoding.Unicode.GetString(bytearr, 0, size).ToString();
+			return Encoding.Unicode.GetString(bytearr, 0, size);
 		}
     }
 }

@@ -76,7 +76,7 @@ namespace SybeVo.Windows.Forms
 			SmallIconImage = new System.Windows.Forms.ImageList();
 			SmallIconImage.ImageSize = new System.Drawing.Size( SHFileIcon.GetSystemMetrics(49), SHFileIcon.GetSystemMetrics(50) );
 			this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog;
-			this.Font = new Font( FontFamily.GenericSansSerif, (float)9.0, FontStyle.Regular );
+			this.Font = new Font( FontFamily.GenericSansSerif, 9F, FontStyle.Regular );
 		}
 
 		public FileDialogBase()

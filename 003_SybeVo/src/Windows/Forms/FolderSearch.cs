@@ -202,7 +202,7 @@ namespace SybeVo.Windows.Forms
             if (paramBytes < 0)
                 throw new System.ArgumentException();
 
-            double size = (double)paramBytes;
+            double size = paramBytes;
             for (int i = 0; i < SizeUnit.Length; ++i)
             {
                 if (size < 1024 || i == SizeUnit.Length - 1)
@@ -267,9 +267,9 @@ namespace SybeVo.Windows.Forms
             {
                 foreach (string name in Directory.GetFiles(this.Location, d[i]))
                 {
-                    Entry E = new Entry(new FileInfo(name));
-                    E.ExtType = GetExtString(E.Extension);
-                    this.Add(E);                
+                    Entry entry = new Entry(new FileInfo(name));
+                    entry.ExtType = GetExtString(entry.Extension);
+                    this.Add(entry);                
                     ++fileCount;
                 }
             }
@@ -278,7 +278,7 @@ namespace SybeVo.Windows.Forms
 
             for (int i = 0; i < this.Count; ++i)
             {
-                (this[i] as Entry).SizeString = ByteToKB(Convert.ToInt64((this[i] as Entry).Size));
+                (this[i] as Entry).SizeString = ByteToKB((this[i] as Entry).Size);
             }
             return this.FileCount;
         }

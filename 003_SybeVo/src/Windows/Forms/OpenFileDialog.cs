@@ -107,7 +107,7 @@ namespace SybeVo.Windows.Forms
             {
                 // FilterIndex is 1-based, and anything below 1 is raised to 1. Form_Load subtracts
                 // 1 to get the combo index.
-                if (value < 2) value = 1;
+                if (value < 1) value = 1;
 
                 if (FilterArray.Count < value)
                     throw new ArgumentException("Invalid FilterIndex");
