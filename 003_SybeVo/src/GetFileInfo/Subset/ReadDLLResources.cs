@@ -86,8 +86,7 @@ namespace SybeVo.GetFileInfo.Subset
             { 
                 if (!hlocal.Equals(IntPtr.Zero)) 
                 { 
-                    IntPtr z = IntPtr.Zero; 
-                    if (!z.Equals (LocalFree (hlocal))) 
+                    if (!IntPtr.Zero.Equals (LocalFree (hlocal))) 
                     { 
                         throw (new ArgumentException()); 
                     } 
@@ -226,13 +225,13 @@ namespace SybeVo.GetFileInfo.Subset
             StringBuilder resource_string_b = new StringBuilder( buffer );
 
             // dll handle
-            IntPtr intF = LoadLibrary(dllname);
+            IntPtr hDll = LoadLibrary(dllname);
 
 			//resource stringを取り出す
-			LoadString( intF , id , resource_string_b , buffer );
+			LoadString( hDll , id , resource_string_b , buffer );
 
             //dllのclose
-			FreeLibrary(intF);
+			FreeLibrary(hDll);
 
             return resource_string_b.ToString();
 		}
@@ -255,12 +254,12 @@ namespace SybeVo.GetFileInfo.Subset
             ArrayList resultArray = new ArrayList();
 
             // dll handle
-            IntPtr intF = LoadLibrary(dllname);
+            IntPtr hDll = LoadLibrary(dllname);
 
 			//resource stringを取り出す
             for (uint id = startid; id < endid ; id++)
             {
-                Result = LoadString(intF, id, resource_string_b, buffer);
+                Result = LoadString(hDll, id, resource_string_b, buffer);
                 // LoadString returns the character count; zero means the id is absent, and that id
                 // is left out, so result positions need not match ids.
                 if (Result.ToInt32() != 0)
@@ -270,7 +269,7 @@ namespace SybeVo.GetFileInfo.Subset
             }
 
             //dllのclose
-			FreeLibrary(intF);
+			FreeLibrary(hDll);
 
             return (string[])resultArray.ToArray(typeof(string));
 		}
@@ -294,12 +293,12 @@ namespace SybeVo.GetFileInfo.Subset
 			ArrayList resultArray = new ArrayList();
 
 			// dll handle
-			IntPtr intF = LoadLibrary(dllname);
+			IntPtr hDll = LoadLibrary(dllname);
 
 			//resource stringを取り出す
 			for (uint index=0 ; index < id.Length ;index++)
 			{
-				Result = LoadString(intF, id[index], resource_string_b, buffer);
+				Result = LoadString(hDll, id[index], resource_string_b, buffer);
 				// Missing ids are dropped, not kept as empty entries, so callers must check the
 				// count before indexing by position.
 				if (Result.ToInt32() != 0)
@@ -309,7 +308,7 @@ namespace SybeVo.GetFileInfo.Subset
 			}
 
 			//dllのclose
-			FreeLibrary(intF);
+			FreeLibrary(hDll);
 
 			return (string[])resultArray.ToArray(typeof(string));
 		}
